@@ -1,0 +1,142 @@
+Imports System.IO
+Imports System.Reflection
+Imports DBSelector
+Imports TCData
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+Public Class JobTests
+
+    Private Shared Function Login(ByVal DSN As String, ByVal Type As TCDataHelper.eDataBaseType, ByVal Database As String) As TCDataHelper
+        Dim info As New TCDataHelper.eLoginInfo
+        info.Server = DSN
+        info.Database = Database
+        info.UserName = "sa"
+        info.Password = "TCInstall"
+        info.DatabaseType = Type
+        Dim tc As New TCDataHelper
+        tc.LoginInfo = info
+        Return tc
+    End Function
+
+    Private Shared Sub CallFormHandler(ByVal form As frmMain, ByVal Name As String)
+        GetType(frmMain).GetMethod(Name, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(form, New Object() {form, EventArgs.Empty})
+    End Sub
+
+    <Fact>
+    Public Sub SavedSettingsComeBackAtStart()
+        ' As the application framework does at start (AuthenticationMode.Windows).
+        Threading.Thread.CurrentPrincipal = New System.Security.Principal.WindowsPrincipal(System.Security.Principal.WindowsIdentity.GetCurrent)
+        Dim security As New TCSecurity.TCSecurityHelper
+        Main.SaveConfig("Server", "MelvaLorMySQL")
+        Main.SaveConfig("Database", "MelvaLor")
+        Main.SaveConfig("UserName", security.Encrypt3DES("sa"))
+        Main.SaveConfig("Password", security.Encrypt3DES("TCInstall"))
+        Main.SaveConfig("DatabaseVersion", "5")
+        Main.SaveConfig("DatabasePort", "3306")
+        Main.GetConfigSettings()
+        Assert.Equal("MelvaLorMySQL", Main.Server)
+        Assert.Equal("sa", Main.UserName)
+        Assert.Equal("TCInstall", Main.Password)
+        Assert.NotEqual("TCInstall", Main.GetConfig("Password"))
+        Assert.Equal(Main.DataBaseType.MYSQL, Main.DatabaseVersion)
+        Assert.Equal(3306, Main.DatabasePort)
+    End Sub
+
+    <Fact>
+    Public Sub MainWindowLoadsSettingsDataSourcesAndAddresses()
+        Main.Server = "MelvaLorMySQL"
+        Main.DatabaseVersion = Main.DataBaseType.MYSQL
+        Using form As New frmMain
+            CallFormHandler(form, "frmMain_Load")
+            Assert.Contains("(" & Main.CurrentVersion.ToString & ")", form.Text)
+            Assert.Contains("MelvaLorMySQL", form.cboDataSources.Items.Cast(Of String))
+            Assert.Contains("MelvaLorSQLite", form.cboDataSources.Items.Cast(Of String))
+            Assert.True(form.optDBMySQL.Checked)
+            Assert.Equal("MelvaLorMySQL", form.cboDataSources.Text)
+            Assert.Equal("127.0.0.1", form.txtPublicIP.Text)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub MySQLPortComesFromMyIniOr3306()
+        Dim iniFolder As String = Path.Combine(Environment.CurrentDirectory, "%Program Files%", "MySql", "MySQL Server 5.1")
+        Using form As New frmMain
+            form.optDBMySQL.Checked = True
+            CallFormHandler(form, "SetDBOptions")
+            Assert.Equal("3306", form.txtDBPort.Text)
+            Directory.CreateDirectory(iniFolder)
+            File.WriteAllText(Path.Combine(iniFolder, "my.ini"), "[client]" & vbLf & "port=3300" & vbLf & "[MySQLD]" & vbLf & "; port=1" & vbLf & "PORT = 3310" & vbLf)
+            Try
+                CallFormHandler(form, "SetDBOptions")
+                Assert.Equal("3310", form.txtDBPort.Text)
+            Finally
+                Directory.Delete(Path.Combine(Environment.CurrentDirectory, "%Program Files%"), True)
+            End Try
+        End Using
+    End Sub
+
+    <Theory>
+    <InlineData("MelvaLorMySQL", TCDataHelper.eDataBaseType.MYSQL)>
+    <InlineData("MelvaLorSQLite", TCDataHelper.eDataBaseType.SQLITE)>
+    Public Sub ClearDatabaseEmptiesDataTablesOnly(ByVal DSN As String, ByVal Type As TCDataHelper.eDataBaseType)
+        Dim tc As TCDataHelper = Login(DSN, Type, "MelvaLor")
+        For Each table As String In {"Location", "SystemOptions", "Orders"}
+            tc.ExecuteNonQuery(tc.GetConnectionString, "DROP TABLE IF EXISTS " & table)
+            Assert.True(tc.ExecuteNonQuery(tc.GetConnectionString, "CREATE TABLE " & table & " (ID int)"))
+            Assert.True(tc.ExecuteNonQuery(tc.GetConnectionString, "INSERT INTO " & table & " (ID) VALUES (1)"))
+        Next
+        Main.Server = DSN
+        Main.Database = "MelvaLor"
+        Main.UserName = "sa"
+        Main.Password = "TCInstall"
+        Main.DatabaseVersion = Type
+        Main.DatabasePort = 0
+        Main.ConnectionString = ""
+        Dim Count = Function(table As String) CInt(tc.ExecuteDataset(tc.GetConnectionString, "SELECT COUNT(*) FROM " & table).Tables(0).Rows(0)(0))
+
+        Assert.True(Main.ClearDatabase())
+        Assert.Equal(0, Count("Orders"))
+        Assert.Equal(1, Count("Location"))
+        Assert.Equal(1, Count("SystemOptions"))
+
+        Assert.True(Main.ClearDatabase(True))
+        Assert.Equal(0, Count("Location"))
+        Assert.Equal(1, Count("SystemOptions"))
+    End Sub
+
+    <Fact>
+    Public Sub TestConnectionNeedsAnExistingDatabase()
+        Assert.True(Login("MelvaLorMySQL", TCDataHelper.eDataBaseType.MYSQL, "MelvaLor").TestConnection)
+        Assert.False(Login("MelvaLorMySQL", TCDataHelper.eDataBaseType.MYSQL, "NoSuchDatabase").TestConnection)
+    End Sub
+
+    <Fact>
+    Public Sub FailedStatementIsKeptAsLastDataError()
+        Dim tc As TCDataHelper = Login("MelvaLorSQLite", TCDataHelper.eDataBaseType.SQLITE, "")
+        Assert.False(tc.ExecuteNonQuery(tc.GetConnectionString, "DELETE FROM NoSuchTable"))
+        Assert.IsType(Of Odbc.OdbcException)(tc.LastDataError.GetException)
+        Assert.Throws(Of Odbc.OdbcException)(Function() tc.ExecuteDataset(tc.GetConnectionString, "SELECT * FROM NoSuchTable"))
+    End Sub
+
+    <Fact>
+    Public Sub RemoteServerNeedsTheNetworkLicence()
+        Assert.True(Main.CheckNetworkDB("(local)\CyviNia", 0))
+        ' A name that /etc/hosts gives this machine under another host name than localhost.
+        Dim other As String = (From line In File.ReadAllLines("/etc/hosts")
+                               Let names = line.Split({" "c, ControlChars.Tab}, StringSplitOptions.RemoveEmptyEntries)
+                               Where names.Length > 1 AndAlso names(0).StartsWith("127.") AndAlso names(1) <> "localhost" AndAlso Not Environment.MachineName.ToLower.Contains(names(1).ToLower)
+                               Select names(1)).First
+        Assert.False(Main.CheckNetworkDB(other, 0))
+        Assert.False(Main.CheckNetworkDB(other, &H3F))
+        Assert.True(Main.CheckNetworkDB(other, &H40))
+    End Sub
+
+    <Fact>
+    Public Sub EncryptedSettingsRoundTripAndEmptyStaysEmpty()
+        Dim security As New TCSecurity.TCSecurityHelper
+        Assert.Equal("", security.Encrypt3DES(""))
+        Assert.Equal("", security.Decrypt3DES(""))
+        Assert.Equal("pa ss", security.Decrypt3DES(security.Encrypt3DES("pa ss")))
+    End Sub
+End Class
