@@ -14,6 +14,13 @@ services() {
         CREATE USER IF NOT EXISTS 'sa'@'localhost' IDENTIFIED BY 'TCInstall';
         GRANT ALL ON *.* TO 'sa'@'localhost';"
     mkdir -p /var/lib/melvalor
+    # The product's tables in both databases, from the script that Create Database runs.
+    schema=$(sed -e '/CREATE DATABASE/,/^GO/d' -e 's/^GO/;/' 001_DBSelector/src/MelvaLor.sql)
+    mysql MelvaLor -e "SHOW TABLES LIKE 'Location'" | grep -q . || mysql MelvaLor <<< "$schema"
+    python3 -c 'import sqlite3, sys
+db = sqlite3.connect("/var/lib/melvalor/MelvaLor.sqlite")
+if not db.execute("SELECT 1 FROM sqlite_master WHERE name = ?", ("Location",)).fetchone():
+    db.executescript(sys.argv[1])' "$schema"
     odbcinst -i -s -l -r >/dev/null <<'DSN'
 [MelvaLorMySQL]
 Driver=MariaDB Unicode

@@ -81,10 +81,12 @@ Public Class JobTests
     <InlineData("MelvaLorSQLite", TCDataHelper.eDataBaseType.SQLITE)>
     Public Sub ClearDatabaseEmptiesDataTablesOnly(ByVal DSN As String, ByVal Type As TCDataHelper.eDataBaseType)
         Dim tc As TCDataHelper = Login(DSN, Type, "MelvaLor")
-        For Each table As String In {"Location", "SystemOptions", "Orders"}
-            tc.ExecuteNonQuery(tc.GetConnectionString, "DROP TABLE IF EXISTS " & table)
-            Assert.True(tc.ExecuteNonQuery(tc.GetConnectionString, "CREATE TABLE " & table & " (ID int)"))
-            Assert.True(tc.ExecuteNonQuery(tc.GetConnectionString, "INSERT INTO " & table & " (ID) VALUES (1)"))
+        Dim cs As String = tc.GetConnectionString
+        tc.ExecuteNonQuery(cs, "DROP TABLE IF EXISTS Orders")
+        For Each sql As String In {"CREATE TABLE Orders (ID int)", "INSERT INTO Orders (ID) VALUES (1)",
+                                   "DELETE FROM Location", "INSERT INTO Location (LocationID, Name) VALUES (1, 'Store')",
+                                   "DELETE FROM SystemOptions", "INSERT INTO SystemOptions (OptionName) VALUES ('Version')"}
+            Assert.True(tc.ExecuteNonQuery(cs, sql))
         Next
         Main.Server = DSN
         Main.Database = "MelvaLor"
@@ -93,7 +95,7 @@ Public Class JobTests
         Main.DatabaseVersion = Type
         Main.DatabasePort = 0
         Main.ConnectionString = ""
-        Dim Count = Function(table As String) CInt(tc.ExecuteDataset(tc.GetConnectionString, "SELECT COUNT(*) FROM " & table).Tables(0).Rows(0)(0))
+        Dim Count = Function(table As String) CInt(tc.ExecuteDataset(cs, "SELECT COUNT(*) FROM " & table).Tables(0).Rows(0)(0))
 
         Assert.True(Main.ClearDatabase())
         Assert.Equal(0, Count("Orders"))
@@ -103,6 +105,7 @@ Public Class JobTests
         Assert.True(Main.ClearDatabase(True))
         Assert.Equal(0, Count("Location"))
         Assert.Equal(1, Count("SystemOptions"))
+        tc.ExecuteNonQuery(cs, "DROP TABLE Orders")
     End Sub
 
     <Fact>
@@ -138,5 +141,29 @@ Public Class JobTests
         Assert.Equal("", security.Encrypt3DES(""))
         Assert.Equal("", security.Decrypt3DES(""))
         Assert.Equal("pa ss", security.Decrypt3DES(security.Encrypt3DES("pa ss")))
+    End Sub
+End Class
+
+Public Class NetworkTesterTests
+
+    <Fact>
+    Public Sub PingsAndTestsATcpPort()
+        Dim listener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        listener.Start()
+        Dim port As Integer = CType(listener.LocalEndpoint, Net.IPEndPoint).Port
+        Using form As New frmNetworkTester
+            form.txtServerName.Text = "127.0.0.1"
+            Dim test As MethodInfo = GetType(frmNetworkTester).GetMethod("btnTest_Click", BindingFlags.Instance Or BindingFlags.NonPublic)
+            test.Invoke(form, New Object() {form, EventArgs.Empty})
+            form.optFirewall.Checked = True
+            form.txtServerPort.Value = port
+            test.Invoke(form, New Object() {form, EventArgs.Empty})
+            listener.Stop()
+            test.Invoke(form, New Object() {form, EventArgs.Empty})
+            Assert.Equal({"Ping test results for 127.0.0.1 succeeded.",
+                          "Firewall test results for 127.0.0.1 at port " & port & " succeeded.",
+                          "Firewall test results for 127.0.0.1 at port " & port & " failed.", ""},
+                         form.txtResults.Text.Split({ControlChars.CrLf}, StringSplitOptions.None))
+        End Using
     End Sub
 End Class
