@@ -33,13 +33,15 @@ Password=TCInstall
 Driver=SQLite3
 Database=/var/lib/melvalor/MelvaLor.sqlite
 DSN
+    pgrep -f stubs/sqlserver.py >/dev/null || (setsid python3 stubs/sqlserver.py >/dev/null 2>&1 &)
     pgrep -f stubs/publicip.py >/dev/null || (setsid python3 stubs/publicip.py >/dev/null 2>&1 &)
 }
 
 services
 case "${1:-}" in
     test)
-        timeout 1500 xvfb-run -a dotnet test DBSelector.slnx
+        # The tests save settings in a registry of their own, not in this machine's.
+        MONO_REGISTRY_PATH=$(mktemp -d) timeout 1500 xvfb-run -a dotnet test DBSelector.slnx
         ;;
     start)
         # An installer's step: the common data folder that Create Database copies the scripts to.

@@ -167,3 +167,48 @@ Public Class NetworkTesterTests
         End Using
     End Sub
 End Class
+
+Public Class SqlServerTests
+
+    Private Shared Function SqlLogin(ByVal Database As String) As TCDataHelper
+        Dim info As New TCDataHelper.eLoginInfo
+        info.Server = "(local)\CyviNia"
+        info.Database = Database
+        info.UserName = "sa"
+        info.Password = "TCInstall"
+        info.DatabaseType = TCDataHelper.eDataBaseType.SQL2008
+        Dim tc As New TCDataHelper
+        tc.LoginInfo = info
+        Return tc
+    End Function
+
+    <Fact>
+    Public Sub ConnectsToMasterButNotToAMissingDatabase()
+        Dim tc As TCDataHelper = SqlLogin("master")
+        Assert.True(tc.TestConnection)
+        Assert.Equal("master", tc.ExecuteDataset(tc.GetConnectionString, "SELECT * FROM master..sysdatabases WHERE Name = 'MASTER'").Tables(0).Rows(0)(0))
+        Assert.False(SqlLogin("NoSuchDatabase").TestConnection)
+    End Sub
+
+    <Fact>
+    Public Sub ClearDatabaseEmptiesDataTablesOnly()
+        Dim master As TCDataHelper = SqlLogin("master")
+        Assert.True(master.ExecuteNonQuery(master.GetConnectionString, "IF EXISTS(SELECT * FROM master..sysdatabases WHERE Name = 'ClearTest') DROP DATABASE [ClearTest] CREATE DATABASE [ClearTest]"))
+        Dim tc As TCDataHelper = SqlLogin("ClearTest")
+        Dim cs As String = tc.GetConnectionString
+        For Each sql As String In {"CREATE TABLE Location (LocationID int)", "CREATE TABLE SystemOptions (OptionName varchar(50))", "CREATE TABLE Orders (ID int)",
+                                   "INSERT INTO Location VALUES (1)", "INSERT INTO SystemOptions VALUES ('Version')", "INSERT INTO Orders VALUES (1)"}
+            Assert.True(tc.ExecuteNonQuery(cs, sql))
+        Next
+        Main.Server = "(local)\CyviNia"
+        Main.Database = "ClearTest"
+        Main.UserName = "sa"
+        Main.Password = "TCInstall"
+        Main.DatabaseVersion = Main.DataBaseType.SQL2008
+        Main.DatabasePort = 0
+        Main.ConnectionString = ""
+        Assert.True(Main.ClearDatabase())
+        Dim rows As DataRow = tc.ExecuteDataset(cs, "SELECT (SELECT COUNT(*) FROM Orders), (SELECT COUNT(*) FROM Location), (SELECT COUNT(*) FROM SystemOptions)").Tables(0).Rows(0)
+        Assert.Equal({0L, 1L, 1L}, rows.ItemArray)
+    End Sub
+End Class
