@@ -211,4 +211,26 @@ Public Class SqlServerTests
         Dim rows As DataRow = tc.ExecuteDataset(cs, "SELECT (SELECT COUNT(*) FROM Orders), (SELECT COUNT(*) FROM Location), (SELECT COUNT(*) FROM SystemOptions)").Tables(0).Rows(0)
         Assert.Equal({0L, 1L, 1L}, rows.ItemArray)
     End Sub
+
+    <Fact>
+    Public Sub TestConnectionThenApplySavesTheChoice()
+        Dim master As TCDataHelper = SqlLogin("master")
+        Assert.True(master.ExecuteNonQuery(master.GetConnectionString, "IF EXISTS(SELECT * FROM master..sysdatabases WHERE Name = 'ApplyTest') DROP DATABASE [ApplyTest] CREATE DATABASE [ApplyTest]"))
+        Dim tc As TCDataHelper = SqlLogin("ApplyTest")
+        Assert.True(tc.ExecuteNonQuery(tc.GetConnectionString, "CREATE TABLE Location (BumpCode bigint, Corporate bit)"))
+        Threading.Thread.CurrentPrincipal = New System.Security.Principal.WindowsPrincipal(System.Security.Principal.WindowsIdentity.GetCurrent)
+        Using form As New frmMain
+            form.txtDBServer.Text = "(local)\CyviNia"
+            form.txtDBName.Text = "ApplyTest"
+            form.optDBv2008.Checked = True
+            Assert.True(CBool(GetType(frmMain).GetMethod("TestDBConnection", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(form, Nothing)))
+            GetType(frmMain).GetMethod("btnApply_Click", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(form, New Object() {form, EventArgs.Empty})
+        End Using
+        Main.Database = ""
+        Main.GetConfigSettings()
+        Assert.Equal("(local)\CyviNia", Main.Server)
+        Assert.Equal("ApplyTest", Main.Database)
+        Assert.Equal(Main.DataBaseType.SQL2008, Main.DatabaseVersion)
+        Assert.Equal("TCInstall", Main.Password)
+    End Sub
 End Class
