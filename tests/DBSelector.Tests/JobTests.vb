@@ -182,6 +182,12 @@ Public Class SqlServerTests
         Return tc
     End Function
 
+    Private Shared Function NewDatabase(ByVal Name As String) As TCDataHelper
+        Dim master As TCDataHelper = SqlLogin("master")
+        Assert.True(master.ExecuteNonQuery(master.GetConnectionString, "IF EXISTS(SELECT * FROM master..sysdatabases WHERE Name = '" & Name & "') DROP DATABASE [" & Name & "] CREATE DATABASE [" & Name & "]"))
+        Return SqlLogin(Name)
+    End Function
+
     <Fact>
     Public Sub ConnectsToMasterButNotToAMissingDatabase()
         Dim tc As TCDataHelper = SqlLogin("master")
@@ -192,9 +198,7 @@ Public Class SqlServerTests
 
     <Fact>
     Public Sub ClearDatabaseEmptiesDataTablesOnly()
-        Dim master As TCDataHelper = SqlLogin("master")
-        Assert.True(master.ExecuteNonQuery(master.GetConnectionString, "IF EXISTS(SELECT * FROM master..sysdatabases WHERE Name = 'ClearTest') DROP DATABASE [ClearTest] CREATE DATABASE [ClearTest]"))
-        Dim tc As TCDataHelper = SqlLogin("ClearTest")
+        Dim tc As TCDataHelper = NewDatabase("ClearTest")
         Dim cs As String = tc.GetConnectionString
         For Each sql As String In {"CREATE TABLE Location (LocationID int)", "CREATE TABLE SystemOptions (OptionName varchar(50))", "CREATE TABLE Orders (ID int)",
                                    "INSERT INTO Location VALUES (1)", "INSERT INTO SystemOptions VALUES ('Version')", "INSERT INTO Orders VALUES (1)"}
@@ -214,9 +218,7 @@ Public Class SqlServerTests
 
     <Fact>
     Public Sub TestConnectionThenApplySavesTheChoice()
-        Dim master As TCDataHelper = SqlLogin("master")
-        Assert.True(master.ExecuteNonQuery(master.GetConnectionString, "IF EXISTS(SELECT * FROM master..sysdatabases WHERE Name = 'ApplyTest') DROP DATABASE [ApplyTest] CREATE DATABASE [ApplyTest]"))
-        Dim tc As TCDataHelper = SqlLogin("ApplyTest")
+        Dim tc As TCDataHelper = NewDatabase("ApplyTest")
         Assert.True(tc.ExecuteNonQuery(tc.GetConnectionString, "CREATE TABLE Location (BumpCode bigint, Corporate bit)"))
         Threading.Thread.CurrentPrincipal = New System.Security.Principal.WindowsPrincipal(System.Security.Principal.WindowsIdentity.GetCurrent)
         Using form As New frmMain
