@@ -121,11 +121,11 @@ SYSOBJECTS = "(SELECT name, 'U' AS type FROM sqlite_master WHERE type = 'table' 
 
 
 def run_batch(session, sql):
-    """Runs one batch; returns a list of results, each (columns, rows, rowcount)."""
+    """Runs one batch; returns its result as (columns, rows, rowcount)."""
     steps = database_commands(sql)
     if steps is not None:
         run_database_commands(steps)
-        return [(None, None, None)]
+        return None, None, None
     if re.search(r"master\.\.sysdatabases", sql, re.I):
         db, sql = master(), re.sub(r"master\.\.sysdatabases", 'sysdatabases', sql, flags=re.I)
     else:
@@ -134,12 +134,12 @@ def run_batch(session, sql):
         cursor = db.execute(sql)
     except sqlite3.Warning:  # more than one statement
         db.executescript(sql)
-        return [(None, None, None)]
+        return None, None, None
     except sqlite3.Error as e:
         raise SqlError(50000, str(e))
     if cursor.description:
-        return [([d[0] for d in cursor.description], cursor.fetchall(), None)]
-    return [(None, None, cursor.rowcount if cursor.rowcount >= 0 else None)]
+        return [d[0] for d in cursor.description], cursor.fetchall(), None
+    return None, None, cursor.rowcount if cursor.rowcount >= 0 else None
 
 
 # ---- TDS -----------------------------------------------------------------------------------------
@@ -205,7 +205,7 @@ class Session(socketserver.BaseRequestHandler):
     database = 'master'
 
     def read_message(self):
-        kind, data, status = None, b'', 0
+        data, status = b'', 0
         while True:
             header = self.read(8)
             if not header:
@@ -275,13 +275,11 @@ class Session(socketserver.BaseRequestHandler):
             prefix = envchange(18, b'\x00', b'\x00')
         headers = struct.unpack_from('<I', data)[0]
         sql = data[headers:].decode('utf-16-le')
-        out = []
-        for columns, rows, count in run_batch(self, sql):
-            if columns is None:
-                out.append(done(count=count))
-            else:
-                out.append(result_set(columns, rows) + done(count=len(rows), command=0xC1))
-        self.send(prefix + b''.join(out))
+        columns, rows, count = run_batch(self, sql)
+        if columns is None:
+            self.send(prefix + done(count=count))
+        else:
+            self.send(prefix + result_set(columns, rows) + done(count=len(rows), command=0xC1))
 
     def handle(self):
         while True:
