@@ -5,8 +5,8 @@
 set -euo pipefail
 cd "$(dirname "$0")"
 export MONO_IOMAP=all
-# The program's public-IP page is reached through the stand-in.
-export http_proxy=http://127.0.0.1:8088
+# The program's public-IP page is reached through the stand-in; restore and build go without it.
+proxy=http://127.0.0.1:8088
 
 services() {
     pgrep -x mariadbd >/dev/null || service mariadb start >/dev/null
@@ -41,14 +41,15 @@ services
 case "${1:-}" in
     test)
         # The tests save settings in a registry of their own, not in this machine's.
-        MONO_REGISTRY_PATH=$(mktemp -d) timeout 1500 xvfb-run -a dotnet test DBSelector.slnx
+        dotnet build DBSelector.slnx -v q -nologo
+        http_proxy=$proxy MONO_REGISTRY_PATH=$(mktemp -d) timeout 1500 xvfb-run -a dotnet test DBSelector.slnx --no-build
         ;;
     start)
         # An installer's step: the common data folder that Create Database copies the scripts to.
         mkdir -p /usr/share/CyviNia/MelvaLor
         dotnet build DBSelector.slnx -v q -nologo
         if [ -n "${DISPLAY:-}" ]; then x=(); else x=(xvfb-run -a); fi
-        "${x[@]}" mono 001_DBSelector/src/bin/Debug/net48/DBSelector.exe
+        http_proxy=$proxy "${x[@]}" mono 001_DBSelector/src/bin/Debug/net48/DBSelector.exe
         ;;
     *)
         echo "usage: bash run.sh test|start" >&2
