@@ -19,8 +19,9 @@ services() {
     mysql MelvaLor -e "SHOW TABLES LIKE 'Location'" | grep -q . || mysql MelvaLor <<< "$schema"
     python3 -c 'import sqlite3, sys
 db = sqlite3.connect("/var/lib/melvalor/MelvaLor.sqlite")
-if not db.execute("SELECT 1 FROM sqlite_master WHERE name = ?", ("Location",)).fetchone():
-    db.executescript(sys.argv[1])' "$schema"
+row = db.execute("SELECT sql FROM sqlite_master WHERE name = ?", ("Location",)).fetchone()
+if not row or row[0] not in sys.argv[1]:  # missing, or made by an older script: made anew
+    db.executescript("DROP TABLE IF EXISTS Location; DROP TABLE IF EXISTS SystemOptions;" + sys.argv[1])' "$schema"
     odbcinst -i -s -l -r >/dev/null <<'DSN'
 [MelvaLorMySQL]
 Driver=MariaDB Unicode

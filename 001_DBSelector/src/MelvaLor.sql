@@ -3,7 +3,7 @@ GO
 CREATE TABLE Location (
     LocationID int NOT NULL PRIMARY KEY,
     Name varchar(50) NOT NULL,
-    BumpCode bigint NOT NULL DEFAULT 0,
+    BumpCode int NOT NULL DEFAULT 0,
     Corporate bit NOT NULL DEFAULT 0
 )
 GO

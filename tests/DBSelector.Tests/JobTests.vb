@@ -108,6 +108,22 @@ Public Class JobTests
         tc.ExecuteNonQuery(cs, "DROP TABLE Orders")
     End Sub
 
+    <Theory>
+    <InlineData("MelvaLorMySQL", TCDataHelper.eDataBaseType.MYSQL)>
+    <InlineData("MelvaLorSQLite", TCDataHelper.eDataBaseType.SQLITE)>
+    Public Sub TestConnectionReadsTheCorporateLocation(ByVal DSN As String, ByVal Type As TCDataHelper.eDataBaseType)
+        Dim tc As TCDataHelper = Login(DSN, Type, "MelvaLor")
+        Assert.True(tc.ExecuteNonQuery(tc.GetConnectionString, "DELETE FROM Location"))
+        Assert.True(tc.ExecuteNonQuery(tc.GetConnectionString, "INSERT INTO Location (LocationID, Name, BumpCode, Corporate) VALUES (1, 'Head Office', 5, 1)"))
+        Using form As New frmMain
+            form.txtDBServer.Text = DSN
+            form.txtDBName.Text = "MelvaLor"
+            If Type = TCDataHelper.eDataBaseType.MYSQL Then form.optDBMySQL.Checked = True Else form.optDBSQLite.Checked = True
+            CallFormHandler(form, "SetDBOptions")
+            Assert.True(CBool(GetType(frmMain).GetMethod("TestDBConnection", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(form, Nothing)))
+        End Using
+    End Sub
+
     <Fact>
     Public Sub TestConnectionNeedsAnExistingDatabase()
         Assert.True(Login("MelvaLorMySQL", TCDataHelper.eDataBaseType.MYSQL, "MelvaLor").TestConnection)
