@@ -1,8 +1,10 @@
 #!/usr/bin/env python3
 """Stand-in for Microsoft SQL Server, which can't be had on this machine. It lets DBSelector's own
 SqlClient code run, and no more: it speaks the TDS that Mono's SqlClient sends (PRELOGIN without
-encryption, LOGIN7, SQL batches) on TCP 127.0.0.1:1433 and answers the SQL Server Browser's
-instance query on UDP 127.0.0.1:1434 with that port, for any instance name.
+encryption, LOGIN7, SQL batches) on TCP 127.0.0.1:1433. As the SQL Server Browser on UDP 1434 (all of
+this machine's addresses, since a broadcast does not reach 127.0.0.1) it answers the instance query
+with that port, for any instance name, and the broadcast for all instances with one instance: this
+machine's host name and --instance (CyviNia).
 
 Each database is a SQLite file, DATA/name.mdf; DATA/master.mdf lists them in sysdatabases, with the
 files attached by sp_attach_db. Batches run in SQLite as they were sent, except what SQLite does not
@@ -10,6 +12,7 @@ know: master..sysdatabases, DROP DATABASE / CREATE DATABASE (also behind IF EXIS
 and sysobjects. SQLite's errors go back as TDS errors.
 
     python3 stubs/sqlserver.py [--data DIR] [--port 1433] [--user sa] [--password TCInstall]
+                               [--instance CyviNia]
 """
 import argparse
 import os
@@ -302,15 +305,20 @@ class Session(socketserver.BaseRequestHandler):
 
 
 class Browser(socketserver.BaseRequestHandler):
-    """The SQL Server Browser: CLNT_UCAST_INST (4, instance name) is answered with the TCP port."""
+    """The SQL Server Browser: CLNT_UCAST_INST (4, instance name) is answered with the TCP port of that
+    instance, CLNT_BCAST_EX (2) with the one instance that this stand-in is."""
 
     def handle(self):
         data, sock = self.request
         if data[:1] == b'\x04':
             instance = data[1:].split(b'\x00')[0].decode('ascii', 'replace')
-            text = 'ServerName;%s;InstanceName;%s;IsClustered;No;Version;10.50.1600.1;tcp;%d;;' % (
-                socket.gethostname(), instance, ARGS.port)
-            sock.sendto(b'\x05' + struct.pack('<H', len(text)) + text.encode('ascii'), self.client_address)
+        elif data[:1] == b'\x02':
+            instance = ARGS.instance
+        else:
+            return
+        text = 'ServerName;%s;InstanceName;%s;IsClustered;No;Version;10.50.1600.1;tcp;%d;;' % (
+            socket.gethostname(), instance, ARGS.port)
+        sock.sendto(b'\x05' + struct.pack('<H', len(text)) + text.encode('ascii'), self.client_address)
 
 
 class TcpServer(socketserver.ThreadingTCPServer):
@@ -325,10 +333,11 @@ if __name__ == '__main__':
     parser.add_argument('--browser-port', type=int, default=1434)
     parser.add_argument('--user', default='sa')
     parser.add_argument('--password', default='TCInstall')
+    parser.add_argument('--instance', default='CyviNia')
     ARGS = parser.parse_args()
     os.makedirs(ARGS.data, exist_ok=True)
     master().executescript('CREATE TABLE IF NOT EXISTS sysdatabases (name TEXT COLLATE NOCASE PRIMARY KEY, filename TEXT);'
                            "INSERT OR IGNORE INTO sysdatabases VALUES ('master', '%s')" % os.path.join(ARGS.data, 'master.mdf'))
-    browser = socketserver.ThreadingUDPServer(('127.0.0.1', ARGS.browser_port), Browser)
+    browser = socketserver.ThreadingUDPServer(('', ARGS.browser_port), Browser)
     threading.Thread(target=browser.serve_forever, daemon=True).start()
     TcpServer(('127.0.0.1', ARGS.port), Session).serve_forever()

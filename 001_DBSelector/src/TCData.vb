@@ -150,14 +150,31 @@ Namespace Global.TCData
             Public Name As String
         End Class
 
+        ''' <summary>
+        ''' Broadcasts the SQL Server Browser's request for all instances (0x02) to UDP 1434 and
+        ''' names each instance in the answers that arrive within two seconds server\instance.
+        ''' No answer gives an empty array.
+        ''' </summary>
         Public Function EnumerateServers() As ServerInstance()
             Dim servers As New List(Of ServerInstance)
-            For Each row As DataRow In Sql.SqlDataSourceEnumerator.Instance.GetDataSources.Rows
-                Dim server As New ServerInstance
-                server.Name = row("ServerName").ToString
-                If row("InstanceName").ToString <> "" Then server.Name &= "\" & row("InstanceName").ToString
-                servers.Add(server)
-            Next
+            Using udp As New Net.Sockets.UdpClient
+                udp.EnableBroadcast = True
+                udp.Send({CByte(2)}, 1, New Net.IPEndPoint(Net.IPAddress.Broadcast, 1434))
+                Dim wait As Stopwatch = Stopwatch.StartNew
+                Do While wait.ElapsedMilliseconds < 2000 AndAlso udp.Client.Poll(CInt(2000 - wait.ElapsedMilliseconds) * 1000, Net.Sockets.SelectMode.SelectRead)
+                    Dim from As Net.IPEndPoint = Nothing
+                    Dim answer As Byte() = udp.Receive(from)
+                    ' 0x05, the length of the records, then "ServerName;X;InstanceName;Y;...;;" for each.
+                    If answer(0) <> 5 Then Continue Do
+                    Dim records As String = Text.Encoding.ASCII.GetString(answer, 3, BitConverter.ToUInt16(answer, 1))
+                    For Each record As String In records.Split({";;"}, StringSplitOptions.RemoveEmptyEntries)
+                        Dim fields As String() = record.Split(";"c)
+                        Dim server As New ServerInstance
+                        server.Name = fields(1) & "\" & fields(3)
+                        servers.Add(server)
+                    Next
+                Loop
+            End Using
             Return servers.ToArray
         End Function
 

@@ -213,6 +213,14 @@ Public Class SqlServerTests
     End Sub
 
     <Fact>
+    Public Sub ServerDropDownAddsTheInstancesThatAnswer()
+        Using form As New frmMain
+            GetType(frmMain).GetMethod("txtDBServer2_DropDown", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(form, New Object() {form, EventArgs.Empty})
+            Assert.Equal({"(local)\CyviNia", "(local)\MelvaLor", Net.Dns.GetHostName & "\CyviNia"}, form.txtDBServer.Items.Cast(Of String))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ClearDatabaseEmptiesDataTablesOnly()
         Dim tc As TCDataHelper = NewDatabase("ClearTest")
         Dim cs As String = tc.GetConnectionString
