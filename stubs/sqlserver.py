@@ -1,10 +1,11 @@
 #!/usr/bin/env python3
 """Stand-in for Microsoft SQL Server, which can't be had on this machine. It lets DBSelector's own
 SqlClient code run, and no more: it speaks the TDS that Mono's SqlClient sends (PRELOGIN without
-encryption, LOGIN7, SQL batches) on TCP 127.0.0.1:1433. As the SQL Server Browser on UDP 1434 (all of
-this machine's addresses, since a broadcast does not reach 127.0.0.1) it answers the instance query
-with that port, for any instance name, and the broadcast for all instances with one instance: this
-machine's host name and --instance (CyviNia).
+encryption, LOGIN7, SQL batches) on TCP 1433. As the SQL Server Browser on UDP 1434 it answers the
+instance query with that port, for any instance name, and the broadcast for all instances with one
+instance: this machine's host name and --instance (CyviNia). Both listen on all of this machine's
+addresses, since a broadcast does not reach 127.0.0.1 and Mono resolves the host name to the
+network address.
 
 Each database is a SQLite file, DATA/name.mdf; DATA/master.mdf lists them in sysdatabases, with the
 files attached by sp_attach_db. Batches run in SQLite as they were sent, except what SQLite does not
@@ -340,4 +341,4 @@ if __name__ == '__main__':
                            "INSERT OR IGNORE INTO sysdatabases VALUES ('master', '%s')" % os.path.join(ARGS.data, 'master.mdf'))
     browser = socketserver.ThreadingUDPServer(('', ARGS.browser_port), Browser)
     threading.Thread(target=browser.serve_forever, daemon=True).start()
-    TcpServer(('127.0.0.1', ARGS.port), Session).serve_forever()
+    TcpServer(('', ARGS.port), Session).serve_forever()
