@@ -121,6 +121,8 @@ Public Class JobTests
             If Type = TCDataHelper.eDataBaseType.MYSQL Then form.optDBMySQL.Checked = True Else form.optDBSQLite.Checked = True
             CallFormHandler(form, "SetDBOptions")
             Assert.True(CBool(GetType(frmMain).GetMethod("TestDBConnection", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(form, Nothing)))
+            ' The corporate code is kept for the licence check of OK and Apply.
+            Assert.Equal(5L, GetType(frmMain).GetField("mTempSystemAccess", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(form))
         End Using
     End Sub
 
