@@ -161,7 +161,7 @@ Namespace Global.TCData
                 udp.EnableBroadcast = True
                 udp.Send({CByte(2)}, 1, New Net.IPEndPoint(Net.IPAddress.Broadcast, 1434))
                 Dim wait As Stopwatch = Stopwatch.StartNew
-                Do While wait.ElapsedMilliseconds < 2000 AndAlso udp.Client.Poll(CInt(2000 - wait.ElapsedMilliseconds) * 1000, Net.Sockets.SelectMode.SelectRead)
+                Do While wait.ElapsedMilliseconds < 2000 AndAlso udp.Client.Poll(CInt(Math.Max(0, 2000 - wait.ElapsedMilliseconds)) * 1000, Net.Sockets.SelectMode.SelectRead)
                     Dim from As Net.IPEndPoint = Nothing
                     Dim answer As Byte() = udp.Receive(from)
                     ' 0x05, the length of the records, then "ServerName;X;InstanceName;Y;...;;" for each.
