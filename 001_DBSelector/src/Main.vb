@@ -157,12 +157,12 @@ Module Main
             Dim ds As New DataSet
 
             Select Case tc.LoginInfo.DatabaseType
-                Case TCDataHelper.eDataBaseType.SQL2K, TCDataHelper.eDataBaseType.SQL2008
+                Case TCDataHelper.eDataBaseType.SQL2K, TCDataHelper.eDataBaseType.SQL2005, TCDataHelper.eDataBaseType.SQL2008
 
                     ds = tc.ExecuteDataset(tc.GetConnectionString, "select name from sysobjects where type = 'U'")
                 Case TCDataHelper.eDataBaseType.ORACLE
 
-                    ds = tc.ExecuteDataset(tc.GetConnectionString, "select name from sysobjects where type = 'U'")
+                    ds = tc.ExecuteDataset(tc.GetConnectionString, "select table_name from user_tables")
                 Case TCDataHelper.eDataBaseType.MYSQL
 
                     ' MySQL lists its tables through information_schema, so the query runs on a
@@ -409,7 +409,7 @@ Module Main
             Case DataBaseType.SQL2K, DataBaseType.SQL2008
                 dateSelector = "GETDATE()"
             Case DataBaseType.ORACLE
-                dateSelector = "GETDATE()"
+                dateSelector = "SYSDATE"
             Case DataBaseType.MYSQL
                 dateSelector = "now()"
             Case DataBaseType.SQLITE

@@ -24,6 +24,7 @@ Namespace Global.TCData
         ' The numbers are those of Main.DataBaseType, which is assigned to DatabaseType by value.
         Public Enum eDataBaseType
             SQL2K = 1
+            SQL2005 = 2
             ORACLE = 4
             MYSQL = 5
             SQL2008 = 7
@@ -50,7 +51,7 @@ Namespace Global.TCData
 
         Private Function Factory() As DbProviderFactory
             Select Case LoginInfo.DatabaseType
-                Case eDataBaseType.SQL2K, eDataBaseType.SQL2008
+                Case eDataBaseType.SQL2K, eDataBaseType.SQL2005, eDataBaseType.SQL2008
                     Return SqlClientFactory.Instance
                 Case Else
                     Return OdbcFactory.Instance
@@ -65,7 +66,7 @@ Namespace Global.TCData
             Dim info As eLoginInfo = LoginInfo
             If info.ConnectionString <> "" Then Return info.ConnectionString
             Select Case info.DatabaseType
-                Case eDataBaseType.SQL2K, eDataBaseType.SQL2008
+                Case eDataBaseType.SQL2K, eDataBaseType.SQL2005, eDataBaseType.SQL2008
                     Dim sql As New SqlConnectionStringBuilder
                     sql.DataSource = info.Server & If(info.ServerPort <> 0, "," & info.ServerPort, "")
                     sql.InitialCatalog = info.Database

@@ -374,8 +374,10 @@ Public Class frmMain
             cLogin.Database = "master"
             cLogin.UserName = txtDBUserName.Text
             cLogin.Password = txtDBPassword.Text
-            cLogin.DatabaseType = Main.DatabaseVersion
-            cLogin.ServerPort = Main.DatabasePort
+            ' The type and port just tested on the form, which need not be saved yet. Create is
+            ' enabled only for the two SQL Server options.
+            cLogin.DatabaseType = If(optDBv2000.Checked, TCData.TCDataHelper.eDataBaseType.SQL2K, TCData.TCDataHelper.eDataBaseType.SQL2008)
+            cLogin.ServerPort = Val(txtDBPort.Text)
             cLogin.UseTrustedConnection = chkUseTrusted.Checked
             cData.LoginInfo = cLogin
             ' Existence is checked from master. Single quotes are doubled for the literal, so
@@ -413,10 +415,10 @@ Public Class frmMain
             ' closing bracket is doubled, so a]b becomes [a]]b].
             vSQL = vSQL.Replace("[MelvaLor]", "[" & txtDBName.Text.Replace("]", "]]") & "]")
 
-            ' GO is a client-side batch separator that the server does not accept. Each occurrence
-            ' becomes a null character, and the script is split there so each batch runs
-            ' separately.
-            vSQL = vSQL.Replace("GO", vbNullChar)
+            ' GO on a line of its own is a client-side batch separator that the server does not
+            ' accept. Each such line becomes a null character, and the script is split there so
+            ' each batch runs separately. A GO inside a word, as in CATEGORY, stays.
+            vSQL = System.Text.RegularExpressions.Regex.Replace(vSQL, "^\s*GO\s*$", vbNullChar, System.Text.RegularExpressions.RegexOptions.Multiline)
             Dim SQLArray As String() = vSQL.Split(vbNullChar)
             cLogin.Database = "master"
             cData.LoginInfo = cLogin
@@ -575,8 +577,8 @@ Public Class frmMain
                 cLogin.Database = "master"
                 cLogin.UserName = txtDBUserName.Text
                 cLogin.Password = txtDBPassword.Text
-                cLogin.DatabaseType = Main.DatabaseVersion
-                cLogin.ServerPort = Main.DatabasePort
+                cLogin.DatabaseType = If(optDBv2000.Checked, TCData.TCDataHelper.eDataBaseType.SQL2K, TCData.TCDataHelper.eDataBaseType.SQL2008)
+                cLogin.ServerPort = Val(txtDBPort.Text)
                 cLogin.UseTrustedConnection = chkUseTrusted.Checked
                 cData.LoginInfo = cLogin
                 ' The attached database is named after the file. For example C:\Data\Shop01.mdf

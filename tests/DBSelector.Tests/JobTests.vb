@@ -222,8 +222,53 @@ Public Class SqlServerTests
         End Using
     End Sub
 
+    ' Runs the action and answers each message box that it shows with the given button; returns their captions.
+    Private Shared Function Answering(ByVal Answer As Windows.Forms.DialogResult, ByVal Action As Action) As List(Of String)
+        Dim captions As New List(Of String)
+        Using timer As New Windows.Forms.Timer With {.Interval = 200}
+            AddHandler timer.Tick, Sub()
+                                       For Each box As Windows.Forms.Form In Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form).Where(Function(f) f.Modal AndAlso f.DialogResult = Windows.Forms.DialogResult.None).ToList
+                                           captions.Add(box.Text)
+                                           box.DialogResult = Answer
+                                       Next
+                                   End Sub
+            timer.Start()
+            Action()
+        End Using
+        Return captions
+    End Function
+
     <Fact>
-    Public Sub ClearDatabaseEmptiesDataTablesOnly()
+    Public Sub CreateDatabaseRunsTheScriptWithTheTestedChoice()
+        Dim master As TCDataHelper = SqlLogin("master")
+        Assert.True(master.ExecuteNonQuery(master.GetConnectionString, "IF EXISTS(SELECT * FROM master..sysdatabases WHERE Name = 'CreateTest') DROP DATABASE [CreateTest]"))
+        Dim folder As String = Path.Combine(Path.GetTempPath, Path.GetRandomFileName)
+        Directory.CreateDirectory(folder)
+        File.WriteAllText(Path.Combine(folder, "MelvaLor.sql"), "CREATE DATABASE [MelvaLor]" & vbCrLf & "GO" & vbCrLf & "CREATE TABLE CATEGORY (ID int)" & vbCrLf & "GO" & vbCrLf)
+        Main.ApplicationPath = folder
+        Main.CommonDataPath = folder
+        ' The choice saved before is not the one on the form.
+        Main.DatabaseVersion = Main.DataBaseType.MYSQL
+        Main.DatabasePort = 3306
+        Using form As New frmMain
+            form.txtDBServer.Text = "(local)\CyviNia"
+            form.txtDBName.Text = "CreateTest"
+            form.optDBv2008.Checked = True
+            form.txtDBPort.Text = "0"
+            Assert.True(CBool(GetType(frmMain).GetMethod("TestDBConnection", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(form, Nothing)))
+            ' SqlClient holds the failed open of the missing database for a few seconds; a user is slower.
+            SqlClient.SqlConnection.ClearAllPools()
+            Dim shown As List(Of String) = Answering(Windows.Forms.DialogResult.Yes, Sub() GetType(frmMain).GetMethod("btnCreateDatabase_Click", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(form, New Object() {form, EventArgs.Empty}))
+            Assert.Equal({"Confirm Create", "Database Creation"}, shown)
+        End Using
+        Dim created As TCDataHelper = SqlLogin("CreateTest")
+        Assert.Equal(0, created.ExecuteDataset(created.GetConnectionString, "SELECT * FROM CATEGORY").Tables(0).Rows.Count)
+    End Sub
+
+    <Theory>
+    <InlineData(TCDataHelper.eDataBaseType.SQL2008)>
+    <InlineData(TCDataHelper.eDataBaseType.SQL2005)>
+    Public Sub ClearDatabaseEmptiesDataTablesOnly(ByVal Type As TCDataHelper.eDataBaseType)
         Dim tc As TCDataHelper = NewDatabase("ClearTest")
         Dim cs As String = tc.GetConnectionString
         For Each sql As String In {"CREATE TABLE Location (LocationID int)", "CREATE TABLE SystemOptions (OptionName varchar(50))", "CREATE TABLE Orders (ID int)",
@@ -234,10 +279,12 @@ Public Class SqlServerTests
         Main.Database = "ClearTest"
         Main.UserName = "sa"
         Main.Password = "TCInstall"
-        Main.DatabaseVersion = Main.DataBaseType.SQL2008
+        Main.DatabaseVersion = Type
         Main.DatabasePort = 0
         Main.ConnectionString = ""
-        Assert.True(Main.ClearDatabase())
+        Dim cleared As Boolean
+        Assert.Empty(Answering(Windows.Forms.DialogResult.OK, Sub() cleared = Main.ClearDatabase()))
+        Assert.True(cleared)
         Dim rows As DataRow = tc.ExecuteDataset(cs, "SELECT (SELECT COUNT(*) FROM Orders), (SELECT COUNT(*) FROM Location), (SELECT COUNT(*) FROM SystemOptions)").Tables(0).Rows(0)
         Assert.Equal({0L, 1L, 1L}, rows.ItemArray)
     End Sub
