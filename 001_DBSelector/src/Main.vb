@@ -63,14 +63,16 @@ Module Main
                 Case Else
             End Select
             Try
-                ' The key is opened for writing, so a key the caller cannot write to reads as "".
-                ' So does a missing value, through ToString on Nothing, and an unlisted hive.
-                mKey = RKey.OpenSubKey(Key, True)
+                ' The key is opened read-only. A missing value reads as "", through ToString on
+                ' Nothing, and so does an unlisted hive.
+                mKey = RKey.OpenSubKey(Key, False)
                 If Not mKey Is Nothing Then
                     ret = mKey.GetValue(ValueName).ToString
                 End If
             Catch ex As Exception
                 Return "" 'not found, return default
+            Finally
+                If Not mKey Is Nothing Then mKey.Close()
             End Try
             Return ret
         Catch ex As Exception
@@ -290,6 +292,7 @@ Module Main
         Try
             Dim tempKey As RegistryKey = RootKey.OpenSubKey(SubKey, False)
             Dim ret As Object = tempKey.GetValue(KeyName)
+            tempKey.Close()
             Return ret
         Catch ex As Exception
             Return ""
@@ -312,6 +315,7 @@ Module Main
             ' CreateSubKey creates any missing part of the path before the value is written.
             Dim tempKey As RegistryKey = RootKey.CreateSubKey(SubKey)
             tempKey.SetValue(KeyName, Value, ValueType)
+            tempKey.Close()
             Return True
         Catch ex As Exception
             MessageBox.Show(ex.ToString, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
