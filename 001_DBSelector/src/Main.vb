@@ -352,7 +352,7 @@ Module Main
         Dim result As String
         Dim encoding As System.Text.Encoding
         Dim request As System.Net.HttpWebRequest
-        Dim response As System.Net.HttpWebResponse
+        Dim response As System.Net.HttpWebResponse = Nothing
         Dim MyStream As StreamReader
         Try
 
@@ -374,6 +374,7 @@ Module Main
             End If
             Return result
         Catch
+            If Not response Is Nothing Then response.Close()
             Return "<Not Available>"
         End Try
 

@@ -645,7 +645,7 @@ Public Class frmMain
         Me.Cursor = Cursors.AppStarting
         Try
             Dim frmNet As New frmNetworkTester
-            If txtDBName.Text.Contains("/") = True Then txtDBName.Text.Replace("/", "\")
+            If txtDBServer.Text.Contains("/") = True Then txtDBServer.Text = txtDBServer.Text.Replace("/", "\")
             If txtDBServer.Text.Contains("\") = True Then
                 ' Only the host part goes to the tester. For example "POS1\INST" gives "POS1".
                 frmNet.txtServerName.Text = txtDBServer.Text.Substring(0, txtDBServer.Text.IndexOf("\"))
@@ -680,7 +680,7 @@ Public Class frmMain
         Me.Cursor = Cursors.AppStarting
         Dim sName As String
         Try
-            If txtDBName.Text.Contains("/") = True Then txtDBName.Text.Replace("/", "\")
+            If txtDBServer.Text.Contains("/") = True Then txtDBServer.Text = txtDBServer.Text.Replace("/", "\")
             If txtDBServer.Text.Contains("\") = True Then
                 sName = txtDBServer.Text.Substring(0, txtDBServer.Text.IndexOf("\"))
             Else
@@ -729,7 +729,7 @@ Public Class frmMain
 
     Private Sub cboDataSources_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cboDataSources.SelectedIndexChanged
         Try
-            If cboDataSources.Text <> " then" Then
+            If cboDataSources.Text <> "" Then
                 txtDBServer.Text = cboDataSources.Text
             End If
         Catch ex As Exception

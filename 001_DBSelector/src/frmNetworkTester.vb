@@ -5,7 +5,7 @@ Public Class frmNetworkTester
         ' The busy cursor is only reset at the end of this method. Every exception is caught
         ' below, so that reset is always reached.
         Me.Cursor = Cursors.AppStarting
-        Dim myClient As TcpClient
+        Dim myClient As TcpClient = Nothing
         Try
             If optPing.Checked Then
                 ' A ping that throws is not logged. The outer Catch reports it in a message box
@@ -31,6 +31,8 @@ Public Class frmNetworkTester
                         End If
                     Catch ex As Exception ' If we got an exception it's fair to assume that we didn't connect to the server
                         txtResults.Text &= "Firewall test results for " & txtServerName.Text & " at port " & txtServerPort.Text & " failed." & ControlChars.CrLf
+                    Finally
+                        If Not myClient Is Nothing Then myClient.Close()
                     End Try
                 Else
                     MessageBox.Show("You must select a valid server port to test the firewall connection.", "Network Test", MessageBoxButtons.OK, MessageBoxIcon.Error)
