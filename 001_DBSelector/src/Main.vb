@@ -456,12 +456,12 @@ Module Main
                 Case PortTypes.TCP
                     ' The port is opened for every scope and every IP version. BOTH uses the "any
                     ' protocol" setting rather than two rules.
-                    NetSecurity.GloballyOpenPort(portName, portNumber, NetFwTypeLib.NET_FW_SCOPE_.NET_FW_SCOPE_ALL, NetFwTypeLib.NET_FW_IP_PROTOCOL_.NET_FW_IP_PROTOCOL_TCP, NetFwTypeLib.NET_FW_IP_VERSION_.NET_FW_IP_VERSION_MAX)
+                    NetSecurity.GloballyOpenPort(portName, portNumber, NetFwTypeLib.NET_FW_SCOPE_.NET_FW_SCOPE_ALL, NetFwTypeLib.NET_FW_IP_PROTOCOL_.NET_FW_IP_PROTOCOL_TCP, NetFwTypeLib.NET_FW_IP_VERSION_.NET_FW_IP_VERSION_ANY)
                 Case PortTypes.UDP
-                    NetSecurity.GloballyOpenPort(portName, portNumber, NetFwTypeLib.NET_FW_SCOPE_.NET_FW_SCOPE_ALL, NetFwTypeLib.NET_FW_IP_PROTOCOL_.NET_FW_IP_PROTOCOL_UDP, NetFwTypeLib.NET_FW_IP_VERSION_.NET_FW_IP_VERSION_MAX)
+                    NetSecurity.GloballyOpenPort(portName, portNumber, NetFwTypeLib.NET_FW_SCOPE_.NET_FW_SCOPE_ALL, NetFwTypeLib.NET_FW_IP_PROTOCOL_.NET_FW_IP_PROTOCOL_UDP, NetFwTypeLib.NET_FW_IP_VERSION_.NET_FW_IP_VERSION_ANY)
 
                 Case PortTypes.BOTH
-                    NetSecurity.GloballyOpenPort(portName, portNumber, NetFwTypeLib.NET_FW_SCOPE_.NET_FW_SCOPE_ALL, NetFwTypeLib.NET_FW_IP_PROTOCOL_.NET_FW_IP_PROTOCOL_ANY, NetFwTypeLib.NET_FW_IP_VERSION_.NET_FW_IP_VERSION_MAX)
+                    NetSecurity.GloballyOpenPort(portName, portNumber, NetFwTypeLib.NET_FW_SCOPE_.NET_FW_SCOPE_ALL, NetFwTypeLib.NET_FW_IP_PROTOCOL_.NET_FW_IP_PROTOCOL_ANY, NetFwTypeLib.NET_FW_IP_VERSION_.NET_FW_IP_VERSION_ANY)
 
             End Select
             ' A portType outside the enum opens nothing but still returns True.

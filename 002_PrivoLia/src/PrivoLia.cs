@@ -92,6 +92,7 @@ namespace PrivoLia
             obj.Port = portNo;
             obj.Scope = scope;
             obj.Protocol = protocol;
+            obj.IpVersion = ipVersion;
 
             INetFwMgr fwMgr = GetFirewallManager();
             try

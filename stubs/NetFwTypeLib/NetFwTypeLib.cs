@@ -5,7 +5,7 @@ namespace NetFwTypeLib
 {
     public enum NET_FW_SCOPE_ { NET_FW_SCOPE_ALL = 0 }
 
-    public enum NET_FW_IP_VERSION_ { NET_FW_IP_VERSION_MAX = 3 }
+    public enum NET_FW_IP_VERSION_ { NET_FW_IP_VERSION_ANY = 2 }
 
     public enum NET_FW_IP_PROTOCOL_ { NET_FW_IP_PROTOCOL_TCP = 6, NET_FW_IP_PROTOCOL_UDP = 17, NET_FW_IP_PROTOCOL_ANY = 256 }
 
@@ -53,5 +53,6 @@ namespace NetFwTypeLib
         int Port { get; set; }
         NET_FW_SCOPE_ Scope { get; set; }
         NET_FW_IP_PROTOCOL_ Protocol { get; set; }
+        NET_FW_IP_VERSION_ IpVersion { get; set; }
     }
 }
