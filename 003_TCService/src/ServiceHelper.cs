@@ -92,6 +92,7 @@ namespace TCService
                     _count += 1;
 
                 } while (_status != ServiceControllerStatus.Running && _count < 20);
+                _service.Close();
             } catch (Exception _e) {
                 // Rethrowing the caught variable resets the exception's stack trace to this line.
                 throw _e;
@@ -119,6 +120,7 @@ namespace TCService
                     _count += 1;
 
                 } while (_status != ServiceControllerStatus.Stopped && _count < 20);
+                _service.Close();
             } catch (Exception _e) {
                 
                 throw _e;
@@ -134,6 +136,7 @@ namespace TCService
             try {
                 ServiceController _service = new ServiceController(ServiceName);
                 ServiceControllerStatus _status = _service.Status;
+                _service.Close();
                 return _status;
             } catch (Exception _e) {
                 
@@ -173,9 +176,10 @@ namespace TCService
                             _error = Marshal.GetLastWin32Error();
                     } finally {
                         // Runs on every path, including the early return, so the buffer is freed
-                        // exactly once; FreeCoTaskMem accepts IntPtr.Zero if allocation never
-                        // happened.
+                        // exactly once and the controller closed; FreeCoTaskMem accepts IntPtr.Zero
+                        // if allocation never happened.
                         Marshal.FreeCoTaskMem(_buffer);
+                        _service.Close();
                     }
                 } else
                     throw new Exception("QueryServiceConfig failed");
@@ -201,6 +205,7 @@ namespace TCService
                 // Reading Status forces a lookup of the service; the constructor alone does not
                 // fail for an unknown name, so this access is what triggers the exception.
                 ServiceControllerStatus _status = _service.Status;
+                _service.Close();
                 return true;
             } catch {
                 // Any exception, including access errors, is treated as the service not existing.
@@ -221,6 +226,7 @@ namespace TCService
                 // The name is placed inside a quoted WMI object path, so backslashes and single
                 // quotes are escaped first, for example a'b becomes a\'b.
                 string _name = _service.ServiceName.Replace("\\", "\\\\").Replace("'", "\\'");
+                _service.Close();
                 ManagementPath p = new ManagementPath("Win32_Service.Name='" + _name + "'");
                 ManagementObject mo = new ManagementObject(p);
                 // ChangeStartMode receives the enum value itself as its single argument; the
