@@ -19,8 +19,19 @@ Public Class JobTests
         Return tc
     End Function
 
-    Private Shared Sub CallFormHandler(ByVal form As frmMain, ByVal Name As String)
+    Friend Shared Sub CallFormHandler(ByVal form As frmMain, ByVal Name As String)
         GetType(frmMain).GetMethod(Name, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(form, New Object() {form, EventArgs.Empty})
+    End Sub
+
+    ' The saved login that Main.ClearDatabase works from.
+    Friend Shared Sub SetMainLogin(ByVal Server As String, ByVal Database As String, ByVal Type As TCDataHelper.eDataBaseType)
+        Main.Server = Server
+        Main.Database = Database
+        Main.UserName = "sa"
+        Main.Password = "TCInstall"
+        Main.DatabaseVersion = Type
+        Main.DatabasePort = 0
+        Main.ConnectionString = ""
     End Sub
 
     <Fact>
@@ -88,13 +99,7 @@ Public Class JobTests
                                    "DELETE FROM SystemOptions", "INSERT INTO SystemOptions (OptionName) VALUES ('Version')"}
             Assert.True(tc.ExecuteNonQuery(cs, sql))
         Next
-        Main.Server = DSN
-        Main.Database = "MelvaLor"
-        Main.UserName = "sa"
-        Main.Password = "TCInstall"
-        Main.DatabaseVersion = Type
-        Main.DatabasePort = 0
-        Main.ConnectionString = ""
+        SetMainLogin(DSN, "MelvaLor", Type)
         Dim Count = Function(table As String) CInt(tc.ExecuteDataset(cs, "SELECT COUNT(*) FROM " & table).Tables(0).Rows(0)(0))
 
         Assert.True(Main.ClearDatabase())
@@ -217,7 +222,7 @@ Public Class SqlServerTests
     <Fact>
     Public Sub ServerDropDownAddsTheInstancesThatAnswer()
         Using form As New frmMain
-            GetType(frmMain).GetMethod("txtDBServer2_DropDown", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(form, New Object() {form, EventArgs.Empty})
+            JobTests.CallFormHandler(form, "txtDBServer2_DropDown")
             Assert.Equal({"(local)\CyviNia", "(local)\MelvaLor", Net.Dns.GetHostName & "\CyviNia"}, form.txtDBServer.Items.Cast(Of String))
         End Using
     End Sub
@@ -258,7 +263,7 @@ Public Class SqlServerTests
             Assert.True(CBool(GetType(frmMain).GetMethod("TestDBConnection", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(form, Nothing)))
             ' SqlClient holds the failed open of the missing database for a few seconds; a user is slower.
             SqlClient.SqlConnection.ClearAllPools()
-            Dim shown As List(Of String) = Answering(Windows.Forms.DialogResult.Yes, Sub() GetType(frmMain).GetMethod("btnCreateDatabase_Click", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(form, New Object() {form, EventArgs.Empty}))
+            Dim shown As List(Of String) = Answering(Windows.Forms.DialogResult.Yes, Sub() JobTests.CallFormHandler(form, "btnCreateDatabase_Click"))
             Assert.Equal({"Confirm Create", "Database Creation"}, shown)
         End Using
         Dim created As TCDataHelper = SqlLogin("CreateTest")
@@ -275,13 +280,7 @@ Public Class SqlServerTests
                                    "INSERT INTO Location VALUES (1)", "INSERT INTO SystemOptions VALUES ('Version')", "INSERT INTO Orders VALUES (1)"}
             Assert.True(tc.ExecuteNonQuery(cs, sql))
         Next
-        Main.Server = "(local)\CyviNia"
-        Main.Database = "ClearTest"
-        Main.UserName = "sa"
-        Main.Password = "TCInstall"
-        Main.DatabaseVersion = Type
-        Main.DatabasePort = 0
-        Main.ConnectionString = ""
+        JobTests.SetMainLogin("(local)\CyviNia", "ClearTest", Type)
         Dim cleared As Boolean
         Assert.Empty(Answering(Windows.Forms.DialogResult.OK, Sub() cleared = Main.ClearDatabase()))
         Assert.True(cleared)
@@ -299,7 +298,7 @@ Public Class SqlServerTests
             form.txtDBName.Text = "ApplyTest"
             form.optDBv2008.Checked = True
             Assert.True(CBool(GetType(frmMain).GetMethod("TestDBConnection", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(form, Nothing)))
-            GetType(frmMain).GetMethod("btnApply_Click", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(form, New Object() {form, EventArgs.Empty})
+            JobTests.CallFormHandler(form, "btnApply_Click")
         End Using
         Main.Database = ""
         Main.GetConfigSettings()
