@@ -15,7 +15,7 @@ services() {
         GRANT ALL ON *.* TO 'sa'@'localhost';"
     mkdir -p /var/lib/melvalor
     # The product's tables in both databases, from the script that Create Database runs.
-    schema=$(sed -e '/CREATE DATABASE/,/^GO/d' -e 's/^GO/;/' 001_DBSelector/src/MelvaLor.sql)
+    schema=$(sed -e '/CREATE DATABASE/,/^GO/d' -e 's/^GO/;/' DBSelector/MelvaLor.sql)
     mysql MelvaLor -e "SHOW TABLES LIKE 'Location'" | grep -q . || mysql MelvaLor <<< "$schema"
     python3 -c 'import sqlite3, sys
 db = sqlite3.connect("/var/lib/melvalor/MelvaLor.sqlite")
@@ -50,7 +50,7 @@ case "${1:-}" in
         mkdir -p /usr/share/CyviNia/MelvaLor
         dotnet build DBSelector.slnx -v q -nologo
         if [ -n "${DISPLAY:-}" ]; then x=(); else x=(xvfb-run -a); fi
-        http_proxy=$proxy "${x[@]}" mono 001_DBSelector/src/bin/Debug/net48/DBSelector.exe
+        http_proxy=$proxy "${x[@]}" mono DBSelector/bin/Debug/net48/DBSelector.exe
         ;;
     *)
         echo "usage: bash run.sh test|start" >&2
