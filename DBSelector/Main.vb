@@ -119,23 +119,23 @@ Module Main
                 'Networking is enabled.  Send out true for a local machine check
                 Return True
             End If
-            Dim LocalIP As String
-            Dim DataIP As String
-            Dim sever As String = ServerName
+            Dim LocalHostName As String
+            Dim DataHostName As String
+            Dim host As String = ServerName
             ' Any server name containing "(local)" or this machine's name counts as local without
             ' a DNS lookup.
-            If sever.ToLower.Contains("(local)") Or sever.ToLower.Contains(System.Environment.MachineName.ToLower) Then
+            If host.ToLower.Contains("(local)") Or host.ToLower.Contains(System.Environment.MachineName.ToLower) Then
                 Return True
             End If
             ' Drops the instance part before resolving, e.g. "HOST01\INST" becomes "HOST01".
-            If sever.IndexOf("\") <> -1 Then
-                sever = sever.Substring(0, sever.IndexOf("\"))
+            If host.IndexOf("\") <> -1 Then
+                host = host.Substring(0, host.IndexOf("\"))
             End If
             ' Local and database hosts are compared by their resolved DNS host names, not by IP
             ' address.
-            LocalIP = System.Net.Dns.GetHostEntry("localhost").HostName
-            DataIP = System.Net.Dns.GetHostEntry(sever).HostName
-            If LocalIP <> DataIP Then
+            LocalHostName = System.Net.Dns.GetHostEntry("localhost").HostName
+            DataHostName = System.Net.Dns.GetHostEntry(host).HostName
+            If LocalHostName <> DataHostName Then
                 Return False
             End If
             Return True
@@ -170,13 +170,11 @@ Module Main
                     ' MySQL lists its tables through information_schema, so the query runs on a
                     ' connection string built from a second login that names that database. The
                     ' saved database name goes in as a quoted literal with single quotes doubled.
-                    Dim mcomd As New TCDataHelper.eLoginInfo
-
-                    mcomd = tc.LoginInfo
-                    mcomd.Database = "information_schema"
+                    Dim schemaLogin As TCDataHelper.eLoginInfo = tc.LoginInfo
+                    schemaLogin.Database = "information_schema"
 
                     Dim mytc As New TCData.TCDataHelper
-                    mytc.LoginInfo = mcomd
+                    mytc.LoginInfo = schemaLogin
                     ds = tc.ExecuteDataset(mytc.GetConnectionString, "select TABLE_NAME from TABLES where TABLE_SCHEMA = '" & Replace(tc.LoginInfo.Database, "'", "''") & "'")
 
                 Case TCDataHelper.eDataBaseType.SQLITE
@@ -220,13 +218,13 @@ Module Main
     Public Sub GetConfigSettings()
 
         Try
-            Dim tsx As New TCSecurity.TCSecurityHelper
+            Dim ts As New TCSecurity.TCSecurityHelper
 
             Server = GetConfig("Server")
             Database = GetConfig("Database")
             ' The credentials are stored 3DES-encrypted and kept decrypted in the module fields.
-            UserName = tsx.Decrypt3DES(GetConfig("UserName"))
-            Password = tsx.Decrypt3DES(GetConfig("Password"))
+            UserName = ts.Decrypt3DES(GetConfig("UserName"))
+            Password = ts.Decrypt3DES(GetConfig("Password"))
             ' A missing DatabaseVersion falls back to 1 (SQL2K), not to the field's initial
             ' SQL2008. If any conversion throws, the fields after it keep their previous values.
             DatabaseVersion = CInt(GetConfig("DatabaseVersion", "1"))
@@ -630,27 +628,27 @@ Module Main
     End Function
 
     Public Function GetDataLogin(ByVal UseMasterTable As Boolean) As TCDataHelper.eLoginInfo
-        Dim mytc As New TCData.TCDataHelper.eLoginInfo
-        mytc.Server = Server
+        Dim login As New TCData.TCDataHelper.eLoginInfo
+        login.Server = Server
         ' UseMasterTable swaps only the database name to "master". Everything else comes from the
         ' module fields, so GetConfigSettings must have run for this login to hold the saved
         ' settings.
         If UseMasterTable Then
-            mytc.Database = "master"
+            login.Database = "master"
         Else
-            mytc.Database = Database
+            login.Database = Database
         End If
 
-        mytc.UserName = UserName
-        mytc.Password = Password
-        mytc.UseTrustedConnection = UseTrusted
+        login.UserName = UserName
+        login.Password = Password
+        login.UseTrustedConnection = UseTrusted
         ' The module enum is assigned by its numeric value, so its numbering must line up with
         ' TCDataHelper.eDataBaseType.
-        mytc.DatabaseType = DatabaseVersion
-        mytc.ServerPort = DatabasePort
-        mytc.ConnectionString = ConnectionString
-        mytc.UseDSN = UseDSN
-        Return mytc
+        login.DatabaseType = DatabaseVersion
+        login.ServerPort = DatabasePort
+        login.ConnectionString = ConnectionString
+        login.UseDSN = UseDSN
+        Return login
 
     End Function
 

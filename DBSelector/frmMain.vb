@@ -742,7 +742,7 @@ Public Class frmMain
     ''' normally on the first drop-down. If no servers are found, it enumerates again on the next
     ''' drop-down.
     ''' </summary>
-    Private Sub txtDBServer2_DropDown(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtDBServer.DropDown
+    Private Sub txtDBServer_DropDown(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtDBServer.DropDown
         Try
             If txtDBServer.Items.Count = 2 Then
                 Me.Cursor = Cursors.WaitCursor

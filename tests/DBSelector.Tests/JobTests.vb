@@ -222,7 +222,7 @@ Public Class SqlServerTests
     <Fact>
     Public Sub ServerDropDownAddsTheInstancesThatAnswer()
         Using form As New frmMain
-            JobTests.CallFormHandler(form, "txtDBServer2_DropDown")
+            JobTests.CallFormHandler(form, "txtDBServer_DropDown")
             Assert.Equal({"(local)\CyviNia", "(local)\MelvaLor", Net.Dns.GetHostName & "\CyviNia"}, form.txtDBServer.Items.Cast(Of String))
         End Using
     End Sub
