@@ -19,7 +19,6 @@ Public Class frmMain
     Private Function TestDBConnection() As Boolean
         Try
             Dim cData As New TCData.TCDataHelper
-            Dim cSecure As New TCSecurity.TCSecurityHelper
             Dim cLogin As TCData.TCDataHelper.eLoginInfo
             cLogin = New TCData.TCDataHelper.eLoginInfo
             With cLogin
@@ -110,7 +109,6 @@ Public Class frmMain
     Private Function TestConnection() As Boolean
         Try
             Dim cData As New TCData.TCDataHelper
-            Dim cSecure As New TCSecurity.TCSecurityHelper
             Dim cLogin As TCData.TCDataHelper.eLoginInfo
             cLogin = New TCData.TCDataHelper.eLoginInfo
             cLogin.Server = txtDBServer.Text
@@ -138,7 +136,6 @@ Public Class frmMain
             cLogin.ServerPort = Val(txtDBPort.Text)
             cLogin.UseTrustedConnection = chkUseTrusted.Checked
             cLogin.ConnectionString = txtConnectionString.Text
-            cData.LoginInfo = cLogin
             cData.LoginInfo = cLogin
             If cData.TestConnection = True Then
                 Return True
@@ -367,7 +364,7 @@ Public Class frmMain
         End If
         Try
             Dim cData As New TCData.TCDataHelper
-            Dim rDS As New DataSet
+            Dim rDS As DataSet
             Dim cLogin As TCData.TCDataHelper.eLoginInfo
             cLogin = New TCData.TCDataHelper.eLoginInfo
             cLogin.Server = txtDBServer.Text
@@ -475,7 +472,6 @@ Public Class frmMain
             Dim cSecure As New TCSecurity.TCSecurityHelper
             Main.SaveConfig("Server", txtDBServer.Text)
             Main.SaveConfig("Database", txtDBName.Text)
-            If IsNothing(cSecure) Then cSecure = New TCSecurity.TCSecurityHelper
             Main.SaveConfig("UserName", cSecure.Encrypt3DES(txtDBUserName.Text))
             Main.SaveConfig("Password", cSecure.Encrypt3DES(txtDBPassword.Text))
             Main.SaveConfig("UseTrusted", chkUseTrusted.Checked)
@@ -491,28 +487,28 @@ Public Class frmMain
             ' Each database type is stored as a numeric code, and the same code goes to both
             ' stores. Readers of DatabaseVersion depend on these exact numbers.
             If optDBv2000.Checked = True Then
-                SaveSetting(My.Application.Info.ProductName, "Database", "DatabaseVersion", 1)
-                Main.SaveConfig("DatabaseVersion", 1)
+                SaveSetting(My.Application.Info.ProductName, "Database", "DatabaseVersion", Main.DataBaseType.SQL2K)
+                Main.SaveConfig("DatabaseVersion", Main.DataBaseType.SQL2K)
                 SaveSetting(My.Application.Info.ProductName, "Database", "UseDSN", False)
                 Main.SaveConfig("UseDSN", False)
             ElseIf optDBv2008.Checked = True Then
-                SaveSetting(My.Application.Info.ProductName, "Database", "DatabaseVersion", 7)
-                Main.SaveConfig("DatabaseVersion", 7)
+                SaveSetting(My.Application.Info.ProductName, "Database", "DatabaseVersion", Main.DataBaseType.SQL2008)
+                Main.SaveConfig("DatabaseVersion", Main.DataBaseType.SQL2008)
                 SaveSetting(My.Application.Info.ProductName, "Database", "UseDSN", False)
                 Main.SaveConfig("UseDSN", False)
             ElseIf optDBOracle.Checked = True Then
-                SaveSetting(My.Application.Info.ProductName, "Database", "DatabaseVersion", 4)
-                Main.SaveConfig("DatabaseVersion", 4)
+                SaveSetting(My.Application.Info.ProductName, "Database", "DatabaseVersion", Main.DataBaseType.ORACLE)
+                Main.SaveConfig("DatabaseVersion", Main.DataBaseType.ORACLE)
                 SaveSetting(My.Application.Info.ProductName, "Database", "UseDSN", True)
                 Main.SaveConfig("UseDSN", True)
             ElseIf optDBMySQL.Checked = True Then
-                SaveSetting(My.Application.Info.ProductName, "Database", "DatabaseVersion", 5)
-                Main.SaveConfig("DatabaseVersion", 5)
+                SaveSetting(My.Application.Info.ProductName, "Database", "DatabaseVersion", Main.DataBaseType.MYSQL)
+                Main.SaveConfig("DatabaseVersion", Main.DataBaseType.MYSQL)
                 SaveSetting(My.Application.Info.ProductName, "Database", "UseDSN", True)
                 Main.SaveConfig("UseDSN", True)
             ElseIf optDBSQLite.Checked = True Then
-                SaveSetting(My.Application.Info.ProductName, "Database", "DatabaseVersion", 8)
-                Main.SaveConfig("DatabaseVersion", 8)
+                SaveSetting(My.Application.Info.ProductName, "Database", "DatabaseVersion", Main.DataBaseType.SQLITE)
+                Main.SaveConfig("DatabaseVersion", Main.DataBaseType.SQLITE)
                 SaveSetting(My.Application.Info.ProductName, "Database", "UseDSN", True)
                 Main.SaveConfig("UseDSN", True)
             End If
