@@ -10,7 +10,6 @@ namespace PrivoLia
     {
         private const string PROGID_AUTHORIZED_APPLICATION = "HNetCfg.FwAuthorizedApplication";
         private const string PROGID_OPEN_PORT = "HNetCfg.FWOpenPort";
-        private const string PROGID_FIREWALL_MANAGER = "HNetCfg.FwMgr";
 
         /// <summary>
         /// Fetch an instance of firewall manager
@@ -61,7 +60,6 @@ namespace PrivoLia
         /// <param name="ProcessImageFileName">path\programName</param>
         public bool UnAuthorizeProgram(string ProcessImageFileName)
         {
-            Type type = Type.GetTypeFromProgID(PROGID_AUTHORIZED_APPLICATION);
             NetFwTypeLib.INetFwMgr fwMgr = GetFirewallManager();
 
             try
@@ -86,20 +84,20 @@ namespace PrivoLia
 
 
             Type type = Type.GetTypeFromProgID(PROGID_OPEN_PORT);
-			INetFwOpenPort obj = Activator.CreateInstance(type) as INetFwOpenPort;
+			INetFwOpenPort openPort = Activator.CreateInstance(type) as INetFwOpenPort;
 
-			obj.Name = title;
-            obj.Port = portNo;
-            obj.Scope = scope;
-            obj.Protocol = protocol;
-            obj.IpVersion = ipVersion;
+			openPort.Name = title;
+            openPort.Port = portNo;
+            openPort.Scope = scope;
+            openPort.Protocol = protocol;
+            openPort.IpVersion = ipVersion;
 
             INetFwMgr fwMgr = GetFirewallManager();
             try
             {
                 // Entries here apply to any program on this port, unlike the per-program list used
                 // by AuthorizeProgram.
-                fwMgr.LocalPolicy.CurrentProfile.GloballyOpenPorts.Add(obj);
+                fwMgr.LocalPolicy.CurrentProfile.GloballyOpenPorts.Add(openPort);
                 return true;
             }
             catch(Exception)
@@ -123,9 +121,6 @@ namespace PrivoLia
         /// <returns>true if port is open, false otherwise.</returns>
         public bool VerifyOpenPort(string imageName, NetFwTypeLib.NET_FW_IP_VERSION_ ipver, int portNo, string localAddress, NetFwTypeLib.NET_FW_IP_PROTOCOL_ protocol)
         {
-            Type type = Type.GetTypeFromProgID(PROGID_FIREWALL_MANAGER);
-            INetFwMgr obj = Activator.CreateInstance(type) as INetFwMgr;
-
             INetFwMgr fwMgr = GetFirewallManager();
             try
             {
@@ -152,8 +147,6 @@ namespace PrivoLia
         /// <returns>true if active, false otherwise.</returns>
         public bool FirewallEnabled()
         {
-            Type type = Type.GetTypeFromProgID(PROGID_AUTHORIZED_APPLICATION);
-
             NetFwTypeLib.INetFwMgr fwMgr = GetFirewallManager();
             try
             {
